@@ -1,0 +1,24 @@
+using System;
+
+namespace Ejemplos
+{
+    /// <summary>
+    /// One short example per part; the first argument picks it.
+    /// </summary>
+    public static class Program
+    {
+        public static int Main(string[] args)
+        {
+            string ejemplo = args.Length > 0 ? args[0] : "";
+            switch (ejemplo)
+            {
+                case "promociones":
+                    EjemploPromociones.Run();
+                    return 0;
+                default:
+                    Console.WriteLine("Uso: Ejemplos.exe promociones");
+                    return 1;
+            }
+        }
+    }
+}
