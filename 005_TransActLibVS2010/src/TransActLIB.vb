@@ -478,11 +478,9 @@ Public Class TransActLIB
         ' settings changed after the first call do not reach it unless Liberar is called first and
         ' then this method again.
         If IsNothing(ISOTransAct) Then
-            ' If the ProgID is not registered this returns Nothing, and CreateInstance then
-            ' throws. Nothing here catches it, so unlike the other methods the exception reaches
-            ' the caller.
-            TipoTS = Type.GetTypeFromProgID("TransAct.ISOTransAct")
-            ISOTransAct = Activator.CreateInstance(TipoTS)
+            ' If no component answers to the ProgID, CreateObject throws. Nothing here catches
+            ' it, so unlike the other methods the exception reaches the caller.
+            ISOTransAct = CreateObject("TransAct.ISOTransAct")
             With ISOTransAct
                 ' All settings are assigned before the component's own IniciarComponente call, so
                 ' it starts with them in place.

@@ -15,8 +15,11 @@ namespace Ejemplos
                 case "promociones":
                     EjemploPromociones.Run();
                     return 0;
+                case "pagos":
+                    EjemploPagos.Run(args.Length > 1 ? args[1] : "100");
+                    return 0;
                 default:
-                    Console.WriteLine("Uso: Ejemplos.exe promociones");
+                    Console.WriteLine("Uso: Ejemplos.exe promociones | pagos <monto>");
                     return 1;
             }
         }
