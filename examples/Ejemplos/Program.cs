@@ -18,8 +18,11 @@ namespace Ejemplos
                 case "pagos":
                     EjemploPagos.Run(args.Length > 1 ? args[1] : "100");
                     return 0;
+                case "fiscal":
+                    EjemploFiscal.Run(args.Length > 1 ? args[1] : "COM1");
+                    return 0;
                 default:
-                    Console.WriteLine("Uso: Ejemplos.exe promociones | pagos <monto>");
+                    Console.WriteLine("Uso: Ejemplos.exe promociones | pagos <monto> | fiscal <puerto>");
                     return 1;
             }
         }

@@ -5,7 +5,6 @@ using Dalralor;
 using MileLio.Commons.Exceptions;
 using MileLio.Commons.Interfaces;
 using MileLio.Commons.Utils;
-using MileLio.Commons.Utils.Comparers;
 
 namespace MileLio.ImpresionFiscal
 {
@@ -391,10 +390,9 @@ namespace MileLio.ImpresionFiscal
                                 {
                                     decimal total = 0;
                                     List<IFacturaMedioPago> NoVueltos = factura.IFacturaMediosPagoSinVales;
-                                    // The sum starts at index i of the full list. Because "VUELTO"
-                                    // entries skipped earlier did not advance i, some payments can
-                                    // be both printed above and counted here.
-                                    for (int j = i; j < NoVueltos.Count; j++)
+                                    // The sum starts at this payment's place in the full list, so
+                                    // no payment printed above is counted again.
+                                    for (int j = NoVueltos.IndexOf(pago); j < NoVueltos.Count; j++)
                                     {
                                         if (NoVueltos[j].Descripcion == null || !NoVueltos[j].Descripcion.ToUpper().StartsWith("VUELTO"))
                                             total += NoVueltos[j].Monto * NoVueltos[j].ValorCotizacion / factura.ValorCotizacion;
