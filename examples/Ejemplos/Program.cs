@@ -21,8 +21,11 @@ namespace Ejemplos
                 case "fiscal":
                     EjemploFiscal.Run(args.Length > 1 ? args[1] : "COM1");
                     return 0;
+                case "depositos":
+                    EjemploDepositos.Run();
+                    return 0;
                 default:
-                    Console.WriteLine("Uso: Ejemplos.exe promociones | pagos <monto> | fiscal <puerto>");
+                    Console.WriteLine("Uso: Ejemplos.exe promociones | pagos <monto> | fiscal <puerto> | depositos");
                     return 1;
             }
         }
