@@ -5,19 +5,10 @@ using MileLio.Entities;
 using System.Data.Objects;
 using MileLio.Commons;
 using MileLio.Commons.Exceptions;
-using AsientosCommon;
 using System.Data;
-using MileLio.Common.BL.QueryBuilders;
 using MileLio.Commons.Properties;
 using MileLio.Commons.Utils;
-using MileLio.Server.BL.Estructura;
-using CommisionsEngine;
-using PromocionesCommons;
-using MileLio.Common.BL.QueryBuilders.Impl;
 using System.Net.Mail;
-using MileLio.Entities.Estructura;
-using Entities;
-using MileLio.Server.BL.Model.BalanceDTO;
 using MileLio.Server.BL.Model.ReportsDTO;
 namespace MileLio.Common.BL
 {

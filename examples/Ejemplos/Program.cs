@@ -24,8 +24,11 @@ namespace Ejemplos
                 case "depositos":
                     EjemploDepositos.Run();
                     return 0;
+                case "ventas":
+                    EjemploVentas.Run();
+                    return 0;
                 default:
-                    Console.WriteLine("Uso: Ejemplos.exe promociones | pagos <monto> | fiscal <puerto> | depositos");
+                    Console.WriteLine("Uso: Ejemplos.exe promociones | pagos <monto> | fiscal <puerto> | depositos | ventas");
                     return 1;
             }
         }
