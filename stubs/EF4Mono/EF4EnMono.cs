@@ -19,13 +19,15 @@ namespace EF4Mono
 {
     public static class EF4EnMono
     {
-        private static bool preparado;
+        private static readonly Lazy<bool> preparado = new Lazy<bool>(Aplicar);
 
         public static void Preparar()
         {
-            if (preparado)
-                return;
-            preparado = true;
+            var listo = preparado.Value;
+        }
+
+        private static bool Aplicar()
+        {
 
             var recursos = new[] { "EntityFramework.dll", "EntityFramework.SqlServer.dll" }
                 .Select(dll => new Lazy<Assembly>(() => Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, dll))))
@@ -39,6 +41,7 @@ namespace EF4Mono
             var tabla = (DataTable)typeof(DbProviderFactories).GetField("_providerTable", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null);
             Registrar(tabla, "System.Data.SqlClient", typeof(SqlClientFactoryConServicios));
             Registrar(tabla, "Effort.Provider", typeof(Effort.Provider.EffortProviderFactory));
+            return true;
         }
 
         private static void Registrar(DataTable tabla, string invariantName, Type fabrica)

@@ -10,13 +10,8 @@ using Xunit;
 namespace MileLio.Tests
 {
     /// <summary>
-    /// Tests on the fiscal printer's stand-in share one printer, so they never run at once.
-    /// Each starts with the test licence switched on and a new printer on the port.
+    /// Each test starts with the test licence switched on and a new printer on the port.
     /// </summary>
-    [CollectionDefinition("Impresora fiscal", DisableParallelization = true)]
-    public class ImpresoraFiscalCollection { }
-
-    [Collection("Impresora fiscal")]
     public class DalralorTickTests : IDisposable
     {
         private readonly DalralorTick impr;

@@ -14,7 +14,6 @@ namespace MileLio.Tests
     /// <summary>
     /// The printing plug-in as the point of sale calls it, on the printer's stand-in.
     /// </summary>
-    [Collection("Impresora fiscal")]
     public class ImpresionFiscalTests : IDisposable
     {
         private readonly Plugin plugin = new Plugin();

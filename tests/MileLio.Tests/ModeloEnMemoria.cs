@@ -1,5 +1,10 @@
 using System.Data.EntityClient;
 using EF4Mono;
+using Xunit;
+
+// Effort emits its row types with Reflection.Emit, which on Mono fails when two threads do it at
+// once; the fiscal printer's stand-in is one shared device too. The tests run one at a time.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace MileLio.Tests
 {
