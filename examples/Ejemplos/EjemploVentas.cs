@@ -13,8 +13,9 @@ namespace Ejemplos
         public static void Run()
         {
             var contexto = new MileLioEntities(ModeloEnMemoria.Abrir());
-            contexto.CreateObjectSet<TipoDocumento>("TipoDocumentoSet").AddObject(new TipoDocumento { IDTipoDocumento = 1 });
-            contexto.CreateObjectSet<TipoDocumento>("TipoDocumentoSet").AddObject(new TipoDocumento { IDTipoDocumento = 2, EsDevolucion = true });
+            var tipos = contexto.CreateObjectSet<TipoDocumento>("TipoDocumentoSet");
+            tipos.AddObject(new TipoDocumento { IDTipoDocumento = 1 });
+            tipos.AddObject(new TipoDocumento { IDTipoDocumento = 2, EsDevolucion = true });
             contexto.EmptySucursalSet.AddObject(new Sucursal { IDSucursal = 1 });
             contexto.EmptySucursalSet.AddObject(new Sucursal { IDSucursal = 2 });
             var facturas = contexto.CreateObjectSet<Factura>("FacturaSet");

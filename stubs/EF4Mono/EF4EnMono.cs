@@ -28,7 +28,6 @@ namespace EF4Mono
 
         private static bool Aplicar()
         {
-
             var recursos = new[] { "EntityFramework.dll", "EntityFramework.SqlServer.dll" }
                 .Select(dll => new Lazy<Assembly>(() => Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, dll))))
                 .ToList();

@@ -66,9 +66,10 @@ namespace FiscalNET
         /// </summary>
         public int IF_WRITE(string command)
         {
-            int codigo = abierto ? Impresora.Ejecutar(command, out respuesta) : ErrorPuertoCerrado;
-            if (!abierto)
-                respuesta = new string[0];
+            int codigo = ErrorPuertoCerrado;
+            respuesta = new string[0];
+            if (abierto)
+                codigo = Impresora.Ejecutar(command, out respuesta);
             if (codigo != 0 && !NoEvents)
                 throw new InvalidOperationException("Error en la respuesta de la impresora fiscal: código " + codigo + " en " + command);
             return codigo;

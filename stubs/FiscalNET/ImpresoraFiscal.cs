@@ -44,7 +44,7 @@ namespace FiscalNET
 
         private static readonly string[] ComandosDeDocumentoFiscal = { "@PrintFiscalText", "@PrintLineItem", "@LastItemDiscount", "@GeneralDiscount", "@ReturnRecharge", "@ChargeNonRegisteredTax", "@Perceptions", "@Subtotal", "@TotalTender" };
         private static readonly string[] ComandosSinDocumento = { "@SetCustomerData", "@DailyCloseByDate", "@DailyCloseByNumber", "@ConfigureControllerByBlock", "@ConfigureControllerByOne", "@ChangeIVAResponsability", "@ChangeIBNumber", "@SetDateTime", "@SetFantasyName" };
-        private static readonly string[] ComandosLibres = { "@GetConfigurationData", "@HistoryCapacity", "@GetDailyReport", "@GetWorkingMemory", "@SendFirstIVA", "@SetHeaderTrailer", "@SetEmbarkNumber", "@GetDateTime", "@OpenDrawer", "@WriteDisplay", "@FeedReceipt", "@FeedJournal", "@FeedReceiptJournal", "@Sincro", "@PrintVoucher", "@SetVoucherData1", "@SetVoucherData2", "@DNFHFarmacias", "@DNFHReparto" };
+        private static readonly string[] ComandosLibres = { "@GetConfigurationData", "@HistoryCapacity", "@GetDailyReport", "@GetWorkingMemory", "@SetHeaderTrailer", "@SetEmbarkNumber", "@GetDateTime", "@OpenDrawer", "@WriteDisplay", "@FeedReceipt", "@FeedJournal", "@FeedReceiptJournal", "@Sincro", "@PrintVoucher", "@SetVoucherData1", "@SetVoucherData2", "@DNFHFarmacias", "@DNFHReparto" };
 
         private Documento documento = Documento.Ninguno;
         private string letra;
@@ -150,6 +150,9 @@ namespace FiscalNET
                     if (c.Length > 1 && c[1] == "Z")
                         datos.Add((++UltimoZ).ToString(Numero));
                     return c.Length > 1 && (c[1] == "Z" || c[1] == "X") ? 0 : DatosInvalidos;
+                case "@SendFirstIVA":
+                    sesionIVA = true;
+                    return 0;
                 case "@NextIVATransmission":
                     return sesionIVA ? 0 : ComandoNoValido;
                 case "@GetHeaderTrailer":
@@ -160,8 +163,6 @@ namespace FiscalNET
                     datos.Add(guardado ?? "");
                     return 0;
             }
-            if (nombre == "@SendFirstIVA")
-                sesionIVA = true;
             return ComandosSinDocumento.Contains(nombre) || ComandosLibres.Contains(nombre) ? 0 : ComandoDesconocido;
         }
 
