@@ -16,6 +16,7 @@ Public Class ISOTransAct
     Private nUltimoTicket As Integer = 0
     Private nLote As Integer = 1
     Private bPendiente As Boolean = False
+    Private nMontoPendiente As Decimal = 0
     Private nCantidadLote As Integer = 0
     Private nTotalLote As Decimal = 0
     Private sComprobante As String = Nothing
@@ -111,6 +112,7 @@ Public Class ISOTransAct
             Ticket = nUltimoTicket.ToString()
             Aprobado = True
             bPendiente = True
+            nMontoPendiente = Monto
             Respuesta = "Aprobada: autorización " & Autorizacion & ", " & Cuotas & " cuota(s), plan " & Plan
             sComprobante = Comercio & " RUC " & RucComercio & vbCrLf & DirTel & vbCrLf &
                 Tarjeta & " ****" & Right(NroTarjeta, 4) & vbCrLf &
@@ -130,7 +132,7 @@ Public Class ISOTransAct
         End If
         bPendiente = False
         nCantidadLote += 1
-        nTotalLote += Monto
+        nTotalLote += nMontoPendiente
         Respuesta = "Transacción " & Autorizacion & " confirmada con el documento " & Documento
         Return True
     End Function

@@ -119,7 +119,11 @@ Public Class TransActLIBTests
         Assert.True(pagos.ConfirmarTransaccion("0001-00000012"))
         Assert.Equal("Transacción 000001 confirmada con el documento 0001-00000012", pagos.Respuesta)
         Assert.True(Aprobar(pagos, 30D))
+        ' A decline leaves the approved 30 waiting: that amount is confirmed and counted, not the 0.
+        pagos.Monto = 0
+        Assert.False(pagos.RealizarConsulta())
         Assert.True(pagos.ConfirmarTransaccion("0001-00000013"))
+        Assert.Equal("Transacción 000002 confirmada con el documento 0001-00000013", pagos.Respuesta)
 
         pagos.ProcesarCierre()
         Assert.Equal("Cierre del lote 1: 2 transacción(es), total " & 150.5D, pagos.Respuesta)
