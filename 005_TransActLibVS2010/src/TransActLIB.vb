@@ -6,7 +6,7 @@
 ''' </summary>
 Public Class TransActLIB
 
-    Private TipoTS As Type, ISOTransAct As Object
+    Private ISOTransAct As Object
     ''' <summary>
     ''' Assigning Nothing to a Decimal gives 0, so Monto starts at zero.
     ''' </summary>
@@ -716,7 +716,6 @@ Public Class TransActLIB
     ''' collected. A later IniciarComponente creates a new instance with the current settings.
     ''' </summary>
     Public Sub Liberar()
-        TipoTS = Nothing
         ISOTransAct = Nothing
     End Sub
 #End Region
