@@ -56,7 +56,8 @@ namespace MileLio.Common.BL
             if (incluirImporte)
             {
                 // Grouping also by currency keeps amounts in different currencies apart. One SKU
-                // can therefore give several rows per branch.
+                // can therefore give several rows per branch. The amount is net of the invoice's
+                // total discount percentage; an invoice without one counts in full.
                 result = flSetQuery.GroupBy(fl => new
                 {
                     fl.Factura.IDSucursal,
@@ -69,7 +70,7 @@ namespace MileLio.Common.BL
                     IDSucursal = vtaSkuSuc.Key.IDSucursal,
                     MonedaID = (long)vtaSkuSuc.Key.IDMoneda,
                     Unidades = vtaSkuSuc.Sum(fl => fl.Cantidad * (fl.Factura.TipoDocumento.EsDevolucion ? -1 : 1)),
-                    Importe = vtaSkuSuc.Sum(fl => fl.TotalLinea * (fl.Factura.TipoDocumento.EsDevolucion ? -1 : 1) * (decimal)fl.Factura.DescuentoTotalPorcentaje)
+                    Importe = vtaSkuSuc.Sum(fl => fl.TotalLinea * (fl.Factura.TipoDocumento.EsDevolucion ? -1 : 1) * (1 - (fl.Factura.DescuentoTotalPorcentaje ?? 0) / 100))
                 }).ToList();
             }
             else

@@ -19,11 +19,11 @@ namespace Ejemplos
             contexto.EmptySucursalSet.AddObject(new Sucursal { IDSucursal = 1 });
             contexto.EmptySucursalSet.AddObject(new Sucursal { IDSucursal = 2 });
             var facturas = contexto.CreateObjectSet<Factura>("FacturaSet");
-            facturas.AddObject(new Factura { IDFactura = 1, IDSucursal = 1, IDMoneda = 1, IDTipoDocumento = 1, FechaDocumento = new DateTime(2026, 12, 1), DescuentoTotalPorcentaje = 1 });
-            facturas.AddObject(new Factura { IDFactura = 2, IDSucursal = 1, IDMoneda = 2, IDTipoDocumento = 1, FechaDocumento = new DateTime(2026, 12, 2), DescuentoTotalPorcentaje = 1 });
-            facturas.AddObject(new Factura { IDFactura = 3, IDSucursal = 2, IDMoneda = 1, IDTipoDocumento = 1, FechaDocumento = new DateTime(2026, 12, 3), DescuentoTotalPorcentaje = 0.9m });
-            facturas.AddObject(new Factura { IDFactura = 4, IDSucursal = 1, IDMoneda = 1, IDTipoDocumento = 2, FechaDocumento = new DateTime(2026, 12, 4), DescuentoTotalPorcentaje = 1 });
-            facturas.AddObject(new Factura { IDFactura = 5, IDSucursal = 2, IDMoneda = 1, IDTipoDocumento = 1, FechaDocumento = new DateTime(2026, 12, 4), DescuentoTotalPorcentaje = 1, Suspendida = true });
+            facturas.AddObject(new Factura { IDFactura = 1, IDSucursal = 1, IDMoneda = 1, IDTipoDocumento = 1, FechaDocumento = new DateTime(2026, 12, 1), DescuentoTotalPorcentaje = 0 });
+            facturas.AddObject(new Factura { IDFactura = 2, IDSucursal = 1, IDMoneda = 2, IDTipoDocumento = 1, FechaDocumento = new DateTime(2026, 12, 2), DescuentoTotalPorcentaje = 0 });
+            facturas.AddObject(new Factura { IDFactura = 3, IDSucursal = 2, IDMoneda = 1, IDTipoDocumento = 1, FechaDocumento = new DateTime(2026, 12, 3), DescuentoTotalPorcentaje = 10 });
+            facturas.AddObject(new Factura { IDFactura = 4, IDSucursal = 1, IDMoneda = 1, IDTipoDocumento = 2, FechaDocumento = new DateTime(2026, 12, 4), DescuentoTotalPorcentaje = 0 });
+            facturas.AddObject(new Factura { IDFactura = 5, IDSucursal = 2, IDMoneda = 1, IDTipoDocumento = 1, FechaDocumento = new DateTime(2026, 12, 4), DescuentoTotalPorcentaje = 0, Suspendida = true });
             var lineas = contexto.EmptyFacturaLineaSet;
             lineas.AddObject(new FacturaLinea { IDFacturaLinea = 1, IDFactura = 1, IDSKUEmpresa = 100, Cantidad = 3, TotalLinea = 300 });
             lineas.AddObject(new FacturaLinea { IDFacturaLinea = 2, IDFactura = 1, IDSKUEmpresa = 200, Cantidad = 1, TotalLinea = 45 });

@@ -11,8 +11,8 @@ namespace MileLio.Tests
 {
     /// <summary>
     /// The sales-by-article report on Effort. Branch 1 sells SKU 100 in pesos (1) and dollars (2)
-    /// and SKU 200, takes back one SKU 100 and has a suspended invoice; branch 2 sells SKU 100 with a
-    /// 0.9 total discount factor. ContainsQueryMax is 2 (App.config).
+    /// (no discount set) and SKU 200, takes back one SKU 100 and has a suspended invoice; branch 2
+    /// sells SKU 100 with a 10 % total discount. ContainsQueryMax is 2 (App.config).
     /// </summary>
     public class VentasPorArticuloTests
     {
@@ -26,16 +26,16 @@ namespace MileLio.Tests
             tipos.AddObject(new TipoDocumento { IDTipoDocumento = 2, EsDevolucion = true });
             foreach (var id in new long[] { 1, 2, 3 })
                 contexto.EmptySucursalSet.AddObject(new Sucursal { IDSucursal = id });
-            AgregarFactura(contexto, 1, 1, 1, 1, 1, false, 1m, Tuple.Create(100L, 2m, 20m), Tuple.Create(200L, 1m, 50m));
-            AgregarFactura(contexto, 2, 1, 2, 1, 2, false, 1m, Tuple.Create(100L, 1m, 3m));
-            AgregarFactura(contexto, 3, 2, 1, 1, 3, false, 0.9m, Tuple.Create(100L, 5m, 100m));
-            AgregarFactura(contexto, 4, 1, 1, 2, 4, false, 1m, Tuple.Create(100L, 1m, 10m));
-            AgregarFactura(contexto, 5, 1, 1, 1, 2, true, 1m, Tuple.Create(100L, 7m, 70m));
+            AgregarFactura(contexto, 1, 1, 1, 1, 1, false, 0m, Tuple.Create(100L, 2m, 20m), Tuple.Create(200L, 1m, 50m));
+            AgregarFactura(contexto, 2, 1, 2, 1, 2, false, null, Tuple.Create(100L, 1m, 3m));
+            AgregarFactura(contexto, 3, 2, 1, 1, 3, false, 10m, Tuple.Create(100L, 5m, 100m));
+            AgregarFactura(contexto, 4, 1, 1, 2, 4, false, 0m, Tuple.Create(100L, 1m, 10m));
+            AgregarFactura(contexto, 5, 1, 1, 1, 2, true, 0m, Tuple.Create(100L, 7m, 70m));
             contexto.SaveChanges();
             return new FacturacionCommonMgr { Context = contexto };
         }
 
-        private static void AgregarFactura(MileLioEntities contexto, long id, long sucursal, long moneda, long tipo, int dia, bool suspendida, decimal descuento, params Tuple<long, decimal, decimal>[] lineas)
+        private static void AgregarFactura(MileLioEntities contexto, long id, long sucursal, long moneda, long tipo, int dia, bool suspendida, decimal? descuento, params Tuple<long, decimal, decimal>[] lineas)
         {
             contexto.CreateObjectSet<Entities.Factura>("FacturaSet").AddObject(new Entities.Factura { IDFactura = id, IDSucursal = sucursal, IDMoneda = moneda, IDTipoDocumento = tipo, FechaDocumento = new DateTime(2026, 3, dia), Suspendida = suspendida, DescuentoTotalPorcentaje = descuento });
             foreach (var l in lineas)
