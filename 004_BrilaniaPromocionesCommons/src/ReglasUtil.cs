@@ -78,8 +78,8 @@ namespace Brilania.PromocionesCommons
             // statement ([...] and [^...]). Those metacharacters have
             // to be manually unescaped here.
             pattern = pattern.Replace(@"\[", "[").Replace(@"\]", "]").Replace(@"\^", "^");
-            // The pattern is not anchored, so it matches anywhere in input: "A_" matches "XAB".
-            return System.Text.RegularExpressions.Regex.IsMatch(input, pattern);
+            // Anchored, as SQL LIKE matches the whole value: "A_" matches "AB" but not "XAB".
+            return System.Text.RegularExpressions.Regex.IsMatch(input, "^" + pattern + "$");
         }
 
 

@@ -68,7 +68,8 @@ namespace MileLio.Tests
         // J3
         [Theory]
         [InlineData("ABC123", "AB%", true)]
-        [InlineData("XAB", "A_", true)]
+        [InlineData("AB", "A_", true)]
+        [InlineData("XAB", "A_", false)]
         [InlineData("XA", "A_", false)]
         [InlineData("B7", "[ABC]7", true)]
         [InlineData("D7", "[ABC]7", false)]
@@ -120,7 +121,7 @@ namespace MileLio.Tests
             var main = new RulesParserMainException("principal", inner);
             Assert.Equal("principal\ninterno", main.Message);
             Assert.Same(inner, main.InnerException);
-            Assert.Null(new RuleExcecutionException(null, null, inner).InnerException);
+            Assert.Same(inner, new RuleExcecutionException(null, null, inner).InnerException);
         }
 
         [Fact]

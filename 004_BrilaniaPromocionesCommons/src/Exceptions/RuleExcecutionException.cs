@@ -5,16 +5,16 @@ namespace Brilania.PromocionesCommons.Exceptions
 {
     public class RuleExcecutionException : Exception
     {
-        private IComsRule Regla { get; set; }
-        private IInvoice Factura { get; set; }
+        public IComsRule Regla { get; private set; }
+        public IInvoice Factura { get; private set; }
         private Exception innerException { get; set; }
 
 
         /// <summary>
-        /// Keeps the rule, the invoice and the cause privately; the base message and InnerException
-        /// are not set from them.
+        /// Keeps the rule and the invoice; the cause becomes InnerException and gives the message.
         /// </summary>
         public RuleExcecutionException(IComsRule reglaAAplicar, IInvoice factura, Exception e)
+            : base(e == null ? null : e.Message, e)
         {
             this.Regla = reglaAAplicar;
             this.Factura = factura;
