@@ -1138,7 +1138,8 @@ namespace Dalralor
             // IndexOutOfRangeException.
             int f1 = 15;
             // The checks run from bit 2 upward and the first set bit decides the result. If
-            // several error bits are set, only the lowest one is reported.
+            // several error bits are set, only the lowest one is reported. Bit 7 is no error and
+            // does not hide bit 8.
             if (binary[f1 - 2] == one)
                 return FiscalError.ERROR_IMPRESORA;
 
@@ -1154,7 +1155,7 @@ namespace Dalralor
             if (binary[f1 - 6]== one)
                 return FiscalError.BUFFER_IMPR_LLENO;
 
-            if (binary[f1 - 7] == one)
+            if (binary[f1 - 7] == one && binary[f1 - 8] != one)
                 return FiscalError.SIN_ERROR;
 
             if (binary[f1 - 8] == one)

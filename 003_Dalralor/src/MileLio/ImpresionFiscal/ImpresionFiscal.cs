@@ -708,8 +708,9 @@ namespace MileLio.ImpresionFiscal
                                 throw new BusinessException("El número de Punto de Venta de la impresora ({0}) no concuerda con el número de POS ({1})".FillArguments(initData.PuntoVenta, nroPos));
 
 
-                            // Any failure while reading the version is swallowed. In that case, or
-                            // when the text is not a number, the minimum-version check is skipped.
+                            // A failure while reading the version is swallowed, but an empty
+                            // version is an alarm. After a swallowed failure, or when the text is
+                            // not a number, the minimum-version check is skipped.
                             var versionStr = "";
                             try
                             {
@@ -719,10 +720,10 @@ namespace MileLio.ImpresionFiscal
 
                                 // The version is taken from the last 5 characters, with a comma
                                 // read as a decimal point, and parsed with en-US culture and no
-                                // thousands separators. A string shorter than 5 characters throws,
-                                // and that exception is swallowed too.
-                                versionStr = versionImpresora.Substring(versionImpresora.Length - 5).Replace(',', '.');
+                                // thousands separators. A shorter string is taken whole.
+                                versionStr = versionImpresora.Substring(Math.Max(0, versionImpresora.Length - 5)).Replace(',', '.');
                             }
+                            catch (BusinessException) { throw; }
                             catch { }
 
                             double version;
