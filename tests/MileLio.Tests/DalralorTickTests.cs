@@ -33,7 +33,6 @@ namespace MileLio.Tests
 
         private static List<string> Journal { get { return DriverFiscal.Impresora.Journal; } }
 
-        // J14
         [Fact]
         public void OpenInstance_OpensOnThePort_OrNamesThePortAndTheError()
         {
@@ -54,7 +53,6 @@ namespace MileLio.Tests
             Assert.EndsWith("Error: " + DriverFiscal.ErrorLicencia, ex.Message);
         }
 
-        // J15
         [Fact]
         public void StatusRequest_ReadsNumbersAndOpenDocuments()
         {
@@ -116,7 +114,6 @@ namespace MileLio.Tests
             Assert.StartsWith("Error en la respuesta de la impresora fiscal", ex.Message);
         }
 
-        // J16
         [Fact]
         public void GetInitData_AndGetPrinterVersion_ReadTheIdentity()
         {
@@ -131,7 +128,6 @@ namespace MileLio.Tests
             Assert.Equal("H715 03.02", impr.GetPrinterVersion());
         }
 
-        // J17
         [Fact]
         public void FiscalReceipt_SendsLimitedFiscalTextAndEnUsNumbers()
         {
@@ -180,7 +176,6 @@ namespace MileLio.Tests
             Assert.Equal(new[] { "@OpenFiscalReceipt|T|T" }, Journal);
         }
 
-        // J18
         [Fact]
         public void OtherDocuments_NonFiscalDnfhVoucherAndCancel()
         {
@@ -219,7 +214,6 @@ namespace MileLio.Tests
             Assert.Equal(1, DriverFiscal.Impresora.UltimaNCA);
         }
 
-        // J19
         [Fact]
         public void ReportsAndCloses()
         {
@@ -237,7 +231,6 @@ namespace MileLio.Tests
                 "@GetWorkingMemory", "@HistoryCapacity", "@SendFirstIVA", "@NextIVATransmission" }, Journal);
         }
 
-        // J20
         [Fact]
         public void Configuration()
         {
@@ -279,7 +272,6 @@ namespace MileLio.Tests
             Assert.Equal("Sucursal Centro", impr.IF_READ(3));
         }
 
-        // J21
         [Fact]
         public void Device_AndDisposeClosesThePort()
         {

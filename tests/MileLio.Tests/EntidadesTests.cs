@@ -24,7 +24,6 @@ namespace MileLio.Tests
             return set.ToList().Single();
         }
 
-        // J29
         [Fact]
         public void Sets_ReadEveryStoreColumnThroughTheirViews()
         {

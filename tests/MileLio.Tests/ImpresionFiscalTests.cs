@@ -43,7 +43,6 @@ namespace MileLio.Tests
             return plugin.PrintFactura(factura, 1, "Original", "Fiscal", new List<string> { "Gracias por su compra" }, modelo, "DLR0000123", "COM1", 7);
         }
 
-        // J22
         [Fact]
         public void PrintFactura_InvoiceA_ToRegisteredTaxpayer()
         {
@@ -237,7 +236,6 @@ namespace MileLio.Tests
             Assert.StartsWith("Error en la comunicación con la impresora Fiscal", ex.Message);
         }
 
-        // J23
         [Fact]
         public void PrintTicketCambio_OnePerUnitOrOneForAll()
         {
@@ -260,7 +258,6 @@ namespace MileLio.Tests
             Assert.Single(Comandos("@CloseNonFiscalReceipt"));
         }
 
-        // J24
         [Fact]
         public void RealizarCierre_XOrZ()
         {
@@ -270,7 +267,6 @@ namespace MileLio.Tests
             Assert.Throws<ErrorDeProgramacionException>(() => plugin.RealizarCierre(true, "Fiscal", "615", "", "COM1", 7));
         }
 
-        // J25
         [Fact]
         public void Status_AndLastDocument()
         {
@@ -305,7 +301,6 @@ namespace MileLio.Tests
             Assert.Equal(mensaje, Assert.Throws<BusinessException>(() => plugin.UltimoComprobanteImpresoOK("715", "COM1")).Message);
         }
 
-        // J26
         [Fact]
         public void GetInitData_ChecksSerialPointOfSaleAndVersion()
         {
@@ -336,7 +331,6 @@ namespace MileLio.Tests
             }
         }
 
-        // J27
         [Fact]
         public void PluginIdentity_AndDisplaySetting()
         {

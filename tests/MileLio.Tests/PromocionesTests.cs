@@ -12,7 +12,6 @@ namespace MileLio.Tests
 {
     public class PromocionesTests
     {
-        // J1
         [Fact]
         public void PromoAction_CapsDiscount_FlagsMessage_AndRoundTripsWithoutTag()
         {
@@ -43,7 +42,6 @@ namespace MileLio.Tests
             Assert.False(new PromoAction(PromoActionsEnum.InvoiceDiscount, 10m).ShowMessage);
         }
 
-        // J2
         [Fact]
         public void Numbers_ReadCommaAsDecimalPoint()
         {
@@ -65,7 +63,6 @@ namespace MileLio.Tests
             Assert.Null(ReglasUtil.ToNumberOrNull(null));
         }
 
-        // J3
         [Theory]
         [InlineData("ABC123", "AB%", true)]
         [InlineData("AB", "A_", true)]
@@ -82,7 +79,6 @@ namespace MileLio.Tests
             Assert.Equal(expected, ReglasUtil.IsSqlLikeMatch(input, pattern));
         }
 
-        // J4
         [Fact]
         public void Catalogues_DependOnCulture()
         {
@@ -103,7 +99,6 @@ namespace MileLio.Tests
             Assert.Empty(ReglasUtil.GetPromocionesAcciones(new CultureInfo("fr-FR")));
         }
 
-        // J5
         [Fact]
         public void ParserExceptions_BuildTheirMessages()
         {
@@ -141,7 +136,6 @@ namespace MileLio.Tests
             public bool IsWeekend(DateTime fecha) { return false; }
         }
 
-        // J6
         [Fact]
         public void RuleAttributes_ReadBackByReflection()
         {

@@ -52,7 +52,6 @@ namespace MileLio.Tests
             return ids.Select(id => new SKUEmpresaSelectionData { ID = id }).ToList();
         }
 
-        // J28
         [Fact]
         public void GetVentasPorArticulo_UnitsAndAmountsPerBranchCurrencyAndSku()
         {

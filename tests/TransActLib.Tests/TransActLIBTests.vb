@@ -32,7 +32,6 @@ Public Class TransActLIBTests
         Return pagos.RealizarConsulta()
     End Function
 
-    ' J7
     <Fact>
     Public Sub IniciarComponente_CreatesOnceWithEverySetting()
         Dim pagos = NuevoLib()
@@ -51,7 +50,6 @@ Public Class TransActLIBTests
         Assert.False(primero.ConexionModem)
     End Sub
 
-    ' J8
     <Fact>
     Public Sub RealizarConsulta_ApprovedCopiesResultsBack()
         Dim pagos = NuevoLib()
@@ -106,7 +104,6 @@ Public Class TransActLIBTests
         Assert.NotEqual("", pagos.Respuesta)
     End Sub
 
-    ' J9, J10
     <Fact>
     Public Sub ConfirmarTransaccion_ThenProcesarCierreClosesTheBatch()
         Dim pagos = NuevoLib()
@@ -131,7 +128,6 @@ Public Class TransActLIBTests
         Assert.Equal("Cierre del lote 2: 0 transacción(es), total 0", pagos.Respuesta)
     End Sub
 
-    ' J11
     <Fact>
     Public Sub LeerTarjeta_ReadsThePresentedCard()
         Dim pagos = NuevoLib()
@@ -146,7 +142,6 @@ Public Class TransActLIBTests
         Assert.Equal("541275", pagos.BancoCodigo)
     End Sub
 
-    ' J12
     <Fact>
     Public Sub ImprimirTransaccion_WritesTheLastVoucher()
         Dim pagos = NuevoLib()
@@ -167,7 +162,6 @@ Public Class TransActLIBTests
         Assert.Contains("Autorización 000001 Lote 1 Ticket 1", salida.ToString())
     End Sub
 
-    ' J13
     <Fact>
     Public Sub SettingsReachTheComponentOnlyAfterLiberar()
         Dim pagos = NuevoLib()
