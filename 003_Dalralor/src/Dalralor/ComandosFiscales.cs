@@ -188,8 +188,8 @@ namespace Dalralor
         /// <returns></returns>
         public Tuple<bool, StatusResponse> StatusRequest()
         {
-            StatusResponse lClass = new StatusResponse();
-            bool succes = false;
+            StatusResponse respuesta = new StatusResponse();
+            bool hayError = false;
             int value;
             try
             {
@@ -201,25 +201,25 @@ namespace Dalralor
                 String wruncom = "@StatusRequest";
                 value = IF_WRITE(wruncom);
                 if (value != 0)
-                    succes = true;
+                    hayError = true;
 
                 // Both status words are read before anything is decoded. The fiscal status word
                 // feeds four decoders: status, alerts, open document and open fiscal document.
                 String statusDocumento = IF_READ(6);
                 String statusFiscalData = IF_READ(2);
-                lClass.UltimaFacturaB = IF_READ(3);
-                lClass.UltimaFacturaA = IF_READ(5);
-                lClass.UltimaNCB = IF_READ(7);
-                lClass.UltimaNCA = IF_READ(8);
+                respuesta.UltimaFacturaB = IF_READ(3);
+                respuesta.UltimaFacturaA = IF_READ(5);
+                respuesta.UltimaNCB = IF_READ(7);
+                respuesta.UltimaNCA = IF_READ(8);
                 // Field 1 is the printer status word and goes only to GetPrinterError. Every
                 // status word must hold at least four hex digits, or the decoders throw, and that
                 // exception is rethrown below as a connection error.
-                lClass.ErrorImpresora = GetPrinterError(IF_READ(1));
-                lClass.StatusFiscal = GetStatusFiscal(statusFiscalData);
-                lClass.Alertas = GetAlerts(statusFiscalData);
-                lClass.DocumentoAbierto = HayDocumentoAbierto(statusFiscalData);
-                lClass.DocumentoFiscalAbierto = HayDocumentoFiscalAbierto(statusFiscalData);
-                lClass.CanceladoAnteriorSiDocCerrado = HayCanceladoAnteriorSiDocCerrado(statusDocumento);
+                respuesta.ErrorImpresora = GetPrinterError(IF_READ(1));
+                respuesta.StatusFiscal = GetStatusFiscal(statusFiscalData);
+                respuesta.Alertas = GetAlerts(statusFiscalData);
+                respuesta.DocumentoAbierto = HayDocumentoAbierto(statusFiscalData);
+                respuesta.DocumentoFiscalAbierto = HayDocumentoFiscalAbierto(statusFiscalData);
+                respuesta.CanceladoAnteriorSiDocCerrado = HayCanceladoAnteriorSiDocCerrado(statusDocumento);
                 
             }
             catch (Exception ex)
@@ -232,22 +232,22 @@ namespace Dalralor
             {
                 ThrowExceptionsOnError(true);
             }
-            return new Tuple<bool, StatusResponse>(succes, lClass);
+            return new Tuple<bool, StatusResponse>(hayError, respuesta);
         }
 
         List<String> GetAlerts(String statusFiscalData)
         {
-            var StatusFiscalReturn = new List<String>();
+            var alertas = new List<String>();
             String binary = hex2binary(statusFiscalData);
             // Uses the same index layout as GetPrinterError: a1 - 2 is bit 2 (low battery) and a1
             // - 8 is bit 8 (fiscal memory nearly full). Both alerts can be added at once, and an
             // empty list means neither bit is set.
             int a1 = 15;
             if (binary[a1 - 2] == one)
-                StatusFiscalReturn.Add("Carga de batería baja - La carga de la batería de respaldo de la memoria de trabajo se encuentra baja.");
+                alertas.Add("Carga de batería baja - La carga de la batería de respaldo de la memoria de trabajo se encuentra baja.");
             if (binary[a1 - 8] == one)
-                StatusFiscalReturn.Add("Memoria fiscal a punto de llenarse -La memoria fiscal tiene 30 o menos registros libres.");
-            return StatusFiscalReturn;
+                alertas.Add("Memoria fiscal a punto de llenarse -La memoria fiscal tiene 30 o menos registros libres.");
+            return alertas;
         }
 
         public int GetConfigurationData()
@@ -272,18 +272,18 @@ namespace Dalralor
             // null before using the response.
             if (value != 0)
                 return null;
-            InitDataResponse lClass = new InitDataResponse();
-            lClass.CUIT = IF_READ(3);
-            lClass.Razon_Social = IF_READ(4);
-            lClass.NumeroSerie = IF_READ(5);
-            lClass.FechaInicialización = IF_READ(6);
+            InitDataResponse respuesta = new InitDataResponse();
+            respuesta.CUIT = IF_READ(3);
+            respuesta.Razon_Social = IF_READ(4);
+            respuesta.NumeroSerie = IF_READ(5);
+            respuesta.FechaInicialización = IF_READ(6);
             // Int32.Parse throws FormatException if field 7 is empty or not a plain integer. The
             // other fields are kept as text and are not checked.
-            lClass.PuntoVenta = Int32.Parse(IF_READ(7));
-            lClass.NumIngresosBrutos = IF_READ(8);
-            lClass.FechaInicioActividades = IF_READ(9);
-            lClass.ResponsabilidadIVA = IF_READ(10);
-            return lClass;
+            respuesta.PuntoVenta = Int32.Parse(IF_READ(7));
+            respuesta.NumIngresosBrutos = IF_READ(8);
+            respuesta.FechaInicioActividades = IF_READ(9);
+            respuesta.ResponsabilidadIVA = IF_READ(10);
+            return respuesta;
         }
 
 
@@ -1117,8 +1117,7 @@ namespace Dalralor
         /// </summary>
         private static String hex2binary(String hexvalue)
         {
-            String binval = "";
-            binval = Convert.ToString(Convert.ToInt32(hexvalue, 16), 2);
+            String binval = Convert.ToString(Convert.ToInt32(hexvalue, 16), 2);
             while (binval.Length < hexvalue.Length * 4)
             {
                 // Padding keeps the index-to-bit mapping fixed. Without it, leading zero bits
