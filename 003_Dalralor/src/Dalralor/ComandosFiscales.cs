@@ -121,10 +121,10 @@ namespace Dalralor
             // The command is a pipe-separated string. The raw String parameters are inserted
             // unchanged, so a "|" inside any of them would shift every following field by one
             // position.
-            String wruncom = "@ConfigureControllerByBlock" + "|" + dblVar1.ToEnUsString() + "|" + dblVar2.ToEnUsString() + "|" + dblVar3.ToEnUsString() + "|"
+            String comando = "@ConfigureControllerByBlock" + "|" + dblVar1.ToEnUsString() + "|" + dblVar2.ToEnUsString() + "|" + dblVar3.ToEnUsString() + "|"
                           + byVar4 + "|" + byVar5 + "|" + byVar6 + "|" + byVar7;
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -139,9 +139,9 @@ namespace Dalralor
         /// <returns></returns>
         public int ConfigureControllerByOne(String byVar1, String strVar2)
         {
-            String wruncom = "@ConfigureControllerByOne" + "|" + byVar1 + "|" + strVar2;
+            String comando = "@ConfigureControllerByOne" + "|" + byVar1 + "|" + strVar2;
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -155,10 +155,10 @@ namespace Dalralor
         /// <returns></returns>
         public int ChangeIVAResponsability(String byVar1)
         {
-            String wruncom = "@ChangeIVAResponsability" + "|" + byVar1;
+            String comando = "@ChangeIVAResponsability" + "|" + byVar1;
 
             
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -174,9 +174,9 @@ namespace Dalralor
             // The text is cut to 20 characters before ToFiscalCharacters runs, so the limit
             // applies to the text before conversion.
             strVar1 = strVar1.LimitMaxLength(20).ToFiscalCharacters();
-            String wruncom = "@ChangeIBNumber" + "|" + strVar1;
+            String comando = "@ChangeIBNumber" + "|" + strVar1;
             
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -198,8 +198,8 @@ namespace Dalralor
                 // throws on errors even if it did not before.
                 ThrowExceptionsOnError(false);
 
-                String wruncom = "@StatusRequest";
-                value = IF_WRITE(wruncom);
+                String comando = "@StatusRequest";
+                value = IF_WRITE(comando);
                 if (value != 0)
                     hayError = true;
 
@@ -252,8 +252,8 @@ namespace Dalralor
 
         public int GetConfigurationData()
         {
-            String wruncom = "@GetConfigurationData";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@GetConfigurationData";
+            int nRetorno = IF_WRITE(comando);
             return nRetorno;
         }
 
@@ -266,8 +266,8 @@ namespace Dalralor
         /// <returns></returns>
         public InitDataResponse GetInitData()
         {
-            String wruncom = "@GetInitData";
-            int value = IF_WRITE(wruncom);
+            String comando = "@GetInitData";
+            int value = IF_WRITE(comando);
             // A non-zero IF_WRITE result returns null and reads no fields. Callers must check for
             // null before using the response.
             if (value != 0)
@@ -293,8 +293,8 @@ namespace Dalralor
         /// <returns></returns>
         public String GetPrinterVersion()
         {
-            String wruncom = "@GetPrinterVersion";
-            int value = IF_WRITE(wruncom);
+            String comando = "@GetPrinterVersion";
+            int value = IF_WRITE(comando);
             // Returns null on a failed write. Otherwise it returns response field 3 unchanged.
             if (value != 0)
                 return null;
@@ -308,9 +308,9 @@ namespace Dalralor
         /// <returns></returns>
         public int HistoryCapacity()
         {
-            String wruncom = "@HistoryCapacity";
+            String comando = "@HistoryCapacity";
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -326,9 +326,9 @@ namespace Dalralor
         /// <returns></returns>
         public int DailyClose(String byVar1)
         {
-            String wruncom = "@DailyClose" + "|" + byVar1;
+            String comando = "@DailyClose" + "|" + byVar1;
            
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -352,8 +352,8 @@ namespace Dalralor
             // shorter input is sent as it is.
             strVar1 = strVar1.LimitMaxLength(6); 
             strVar2 = strVar2.LimitMaxLength(6);
-            String wruncom = "@DailyCloseByDate" + "|" + strVar1 + "|" + strVar2 + "|" + byVar3;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@DailyCloseByDate" + "|" + strVar1 + "|" + strVar2 + "|" + byVar3;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -375,8 +375,8 @@ namespace Dalralor
         {
             // Int16 values are written with ToString, so a negative number is sent with a leading
             // "-".
-            String wruncom = "@DailyCloseByNumber" + "|" + nVar1.ToString() + "|" + nVar2.ToString() + "|" + byVar3;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@DailyCloseByNumber" + "|" + nVar1.ToString() + "|" + nVar2.ToString() + "|" + byVar3;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -393,8 +393,8 @@ namespace Dalralor
         {
             // Only the first parameter is truncated. The second is inserted raw.
             strVar1 = strVar1.LimitMaxLength(6);
-            String wruncom = "@GetDailyReport" + "|" + strVar1 + "|" + byVar2;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@GetDailyReport" + "|" + strVar1 + "|" + byVar2;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -408,8 +408,8 @@ namespace Dalralor
         /// <returns></returns>
         public int GetWorkingMemory()
         {
-            String wruncom = "@GetWorkingMemory";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@GetWorkingMemory";
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -420,8 +420,8 @@ namespace Dalralor
         /// <returns></returns>
         public int SendFirstIVA()
         {
-            String wruncom = "@SendFirstIVA";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@SendFirstIVA";
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -432,8 +432,8 @@ namespace Dalralor
         /// <returns></returns>
         public int NextIVATransmission()
         {
-            String wruncom = "@NextIVATransmission";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@NextIVATransmission";
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -447,8 +447,8 @@ namespace Dalralor
         /// <returns></returns>
         public String OpenFiscalReceipt(String byVar1, String byVar2)
         {
-            String wruncom = "@OpenFiscalReceipt" + "|" + byVar1 + "|" + byVar2;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@OpenFiscalReceipt" + "|" + byVar1 + "|" + byVar2;
+            int nRetorno = IF_WRITE(comando);
             // Returns null when the write fails. On success it returns response field 3 as text.
             if (nRetorno != 0)
                 return null;
@@ -473,8 +473,8 @@ namespace Dalralor
                 strVar1 = caracterDobleAncho + strVar1.LimitMaxLength(14).ToFiscalCharacters();
             else
                 strVar1 = strVar1.LimitMaxLength(30).ToFiscalCharacters();
-            String wruncom = "@PrintFiscalText" + "|" + strVar1 + "|" + byVar2;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@PrintFiscalText" + "|" + strVar1 + "|" + byVar2;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -496,8 +496,8 @@ namespace Dalralor
         {
             // Only the first text field is truncated to 20 characters and converted. strVar6 and
             // the by* fields are inserted raw, so they must not contain "|".
-            String wruncom = "@PrintLineItem" + "|" + strVar1.LimitMaxLength(20).ToFiscalCharacters() + "|" + dblVar2.ToEnUsString() + "|" + dblVar3.ToEnUsString() + "|" + dblVar4.ToEnUsString() + "|" + byVar5 + "|" + strVar6 + "|" + byVar7 + "|" + byVar8;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@PrintLineItem" + "|" + strVar1.LimitMaxLength(20).ToFiscalCharacters() + "|" + dblVar2.ToEnUsString() + "|" + dblVar3.ToEnUsString() + "|" + dblVar4.ToEnUsString() + "|" + byVar5 + "|" + strVar6 + "|" + byVar7 + "|" + byVar8;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -516,8 +516,8 @@ namespace Dalralor
         {
             // The description is cut to 20 characters. The amount is formatted with ToEnUsString,
             // and the remaining fields are inserted raw.
-            String wruncom = "@LastItemDiscount" + "|" + strVar1.LimitMaxLength(20).ToFiscalCharacters() + "|" + dblVar2.ToEnUsString() + "|" + byVar3 + "|" + byVar4 + "|" + byVar5;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@LastItemDiscount" + "|" + strVar1.LimitMaxLength(20).ToFiscalCharacters() + "|" + dblVar2.ToEnUsString() + "|" + byVar3 + "|" + byVar4 + "|" + byVar5;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -537,8 +537,8 @@ namespace Dalralor
         {
             // Same field rules as LastItemDiscount: only the description is truncated and
             // converted.
-            String wruncom = "@GeneralDiscount" + "|" + strVar1.LimitMaxLength(20).ToFiscalCharacters() + "|" + dblVar2.ToEnUsString() + "|" + byVar3 + "|" + byVar4 + "|" + byVar5;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@GeneralDiscount" + "|" + strVar1.LimitMaxLength(20).ToFiscalCharacters() + "|" + dblVar2.ToEnUsString() + "|" + byVar3 + "|" + byVar4 + "|" + byVar5;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -564,8 +564,8 @@ namespace Dalralor
         {
             // The code text is cut to 20 characters here. strVar5 and the by* fields are inserted
             // raw.
-            String wruncom = "@ReturnRecharge" + "|" + strVar1.LimitMaxLength(20).ToFiscalCharacters() + "|" + dblVar2.ToEnUsString() + "|" + dblVar3.ToEnUsString() + "|" + byVar4 + "|" + strVar5 + "|" + byVar6 + "|" + byVar7 + "|" + byVar8;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@ReturnRecharge" + "|" + strVar1.LimitMaxLength(20).ToFiscalCharacters() + "|" + dblVar2.ToEnUsString() + "|" + dblVar3.ToEnUsString() + "|" + byVar4 + "|" + strVar5 + "|" + byVar6 + "|" + byVar7 + "|" + byVar8;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -577,8 +577,8 @@ namespace Dalralor
         /// <returns></returns>
         public int ChargeNonRegisteredTax(Double dblVar1)
         {
-            String wruncom = "@ChargeNonRegisteredTax" + "|" + dblVar1.ToEnUsString();
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@ChargeNonRegisteredTax" + "|" + dblVar1.ToEnUsString();
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -595,8 +595,8 @@ namespace Dalralor
         {
             // strVar1 is inserted raw, while the description in strVar2 is cut to 20 characters
             // and converted.
-            String wruncom = "@Perceptions" + "|" + strVar1 + "|" + strVar2.LimitMaxLength(20).ToFiscalCharacters() + "|" + dblVar3.ToEnUsString();
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@Perceptions" + "|" + strVar1 + "|" + strVar2.LimitMaxLength(20).ToFiscalCharacters() + "|" + dblVar3.ToEnUsString();
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -612,8 +612,8 @@ namespace Dalralor
         {
             // Only the middle text field is limited, to 26 characters. The other two are inserted
             // raw.
-            String wruncom = "@Subtotal" + "|" + byVar1 + "|" + strVar2.LimitMaxLength(26).ToFiscalCharacters() + "|" + byVar3;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@Subtotal" + "|" + byVar1 + "|" + strVar2.LimitMaxLength(26).ToFiscalCharacters() + "|" + byVar3;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -630,8 +630,8 @@ namespace Dalralor
         public int TotalTender(String strVar1, Double dblVar2, String byVar3, String byVar4)
         {
             // The payment text is cut to 30 characters. byVar3 and byVar4 are inserted raw.
-            String wruncom = "@TotalTender" + "|" + strVar1.LimitMaxLength(30).ToFiscalCharacters() + "|" + dblVar2.ToEnUsString() + "|" + byVar3 + "|" + byVar4;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@TotalTender" + "|" + strVar1.LimitMaxLength(30).ToFiscalCharacters() + "|" + dblVar2.ToEnUsString() + "|" + byVar3 + "|" + byVar4;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -643,8 +643,8 @@ namespace Dalralor
         /// <returns></returns>
         public int CloseFiscalReceipt()
         {
-            String wruncom = "@CloseFiscalReceipt";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@CloseFiscalReceipt";
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -658,8 +658,8 @@ namespace Dalralor
         /// <returns></returns>
         public int OpenNonFiscalReceipt()
         {
-            String wruncom = "@OpenNonFiscalReceipt";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@OpenNonFiscalReceipt";
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -670,8 +670,8 @@ namespace Dalralor
         /// <returns></returns>
         public int OpenNonFiscalSlip()
         {
-            String wruncom = "@OpenNonFiscalSlip";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@OpenNonFiscalSlip";
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -704,9 +704,9 @@ namespace Dalralor
             if (centrado)
                 strVar1 = strVar1.CenterWithSpaces(longMax);
 
-            String wruncom = "@PrintNonFiscalText" + "|" + strVar1.ToFiscalCharacters() + "|" + byVar2;
+            String comando = "@PrintNonFiscalText" + "|" + strVar1.ToFiscalCharacters() + "|" + byVar2;
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -717,8 +717,8 @@ namespace Dalralor
         /// <returns></returns>
         public int CloseNonFiscalReceipt()
         {
-            String wruncom = "@CloseNonFiscalReceipt";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@CloseNonFiscalReceipt";
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -731,8 +731,8 @@ namespace Dalralor
         /// <returns></returns>
         public int OpenDNFH(String byVar1, String byVar2)
         {
-            String wruncom = "@OpenDNFH" + "|" + byVar1 + "|" + byVar2;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@OpenDNFH" + "|" + byVar1 + "|" + byVar2;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -743,8 +743,8 @@ namespace Dalralor
         /// <returns></returns>
         public int CloseDNFH()
         {
-            String wruncom = "@CloseDNFH";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@CloseDNFH";
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -756,8 +756,8 @@ namespace Dalralor
         /// <returns></returns>
         public int DNFHFarmacias(Int16 nVar1)
         {
-            String wruncom = "@DNFHFarmacias" + "|" + nVar1.ToString();
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@DNFHFarmacias" + "|" + nVar1.ToString();
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -769,8 +769,8 @@ namespace Dalralor
         /// <returns></returns>
         public int DNFHReparto(Int16 nVar1)
         {
-            String wruncom = "@DNFHReparto" + "|" + nVar1.ToString();
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@DNFHReparto" + "|" + nVar1.ToString();
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -790,8 +790,8 @@ namespace Dalralor
         {
             // Each text field has its own limit: 30, 20, 16 and 4 characters. byVar3, byVar6 and
             // the Int16 value are sent without any limit.
-            String wruncom = "@SetVoucherData1" + "|" + strVar1.LimitMaxLength(30).ToFiscalCharacters() + "|" + strVar2.LimitMaxLength(20).ToFiscalCharacters()  + "|" + byVar3 + "|" + strVar4.LimitMaxLength(16).ToFiscalCharacters()  + "|" + strVar5.LimitMaxLength(4).ToFiscalCharacters()  + "|" + byVar6 + "|" + nVar7.ToString();
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@SetVoucherData1" + "|" + strVar1.LimitMaxLength(30).ToFiscalCharacters() + "|" + strVar2.LimitMaxLength(20).ToFiscalCharacters()  + "|" + byVar3 + "|" + strVar4.LimitMaxLength(16).ToFiscalCharacters()  + "|" + strVar5.LimitMaxLength(4).ToFiscalCharacters()  + "|" + byVar6 + "|" + nVar7.ToString();
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -814,8 +814,8 @@ namespace Dalralor
         {
             // The field limits in order are 15, 8, 3, 4, 6, 15, 20 and 20 characters. byVar5 and
             // byVar6 are inserted raw.
-            String wruncom = "@SetVoucherData2" + "|" + strVar1.LimitMaxLength(15).ToFiscalCharacters() + "|" + strVar2.LimitMaxLength(8).ToFiscalCharacters() + "|" + strVar3.LimitMaxLength(3).ToFiscalCharacters() + "|" + strVar4.LimitMaxLength(4).ToFiscalCharacters() + "|" + byVar5 + "|" + byVar6 + "|" + strVar7.LimitMaxLength(6).ToFiscalCharacters() + "|" + strVar8.LimitMaxLength(15).ToFiscalCharacters() + "|" + strVar9.LimitMaxLength(20).ToFiscalCharacters() + "|" + strVar10.LimitMaxLength(20).ToFiscalCharacters();
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@SetVoucherData2" + "|" + strVar1.LimitMaxLength(15).ToFiscalCharacters() + "|" + strVar2.LimitMaxLength(8).ToFiscalCharacters() + "|" + strVar3.LimitMaxLength(3).ToFiscalCharacters() + "|" + strVar4.LimitMaxLength(4).ToFiscalCharacters() + "|" + byVar5 + "|" + byVar6 + "|" + strVar7.LimitMaxLength(6).ToFiscalCharacters() + "|" + strVar8.LimitMaxLength(15).ToFiscalCharacters() + "|" + strVar9.LimitMaxLength(20).ToFiscalCharacters() + "|" + strVar10.LimitMaxLength(20).ToFiscalCharacters();
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -827,9 +827,9 @@ namespace Dalralor
         /// <returns></returns>
         public int PrintVoucher(String byVar1)
         {
-            String wruncom = "@PrintVoucher" + "|" + byVar1;
+            String comando = "@PrintVoucher" + "|" + byVar1;
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -840,8 +840,8 @@ namespace Dalralor
         /// <returns></returns>
         public int Cancel()
         {
-            String wruncom = "@Cancel";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@Cancel";
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -857,8 +857,8 @@ namespace Dalralor
         public int BarCode(String byVar1, String strVar2, String byVar3, String byVar4)
         {   
             // The bar-code text is cut to 32 characters. The three by* fields are inserted raw.
-            String wruncom = "@BarCode" + "|" + byVar1 + "|" + strVar2.LimitMaxLength(32).ToFiscalCharacters() + "|" + byVar3 + "|" + byVar4;
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@BarCode" + "|" + byVar1 + "|" + strVar2.LimitMaxLength(32).ToFiscalCharacters() + "|" + byVar3 + "|" + byVar4;
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -870,9 +870,9 @@ namespace Dalralor
         /// <returns></returns>
         public int FeedReceipt(Int16 nVar1)
         {
-            String wruncom = "@FeedReceipt" + "|" + nVar1.ToString();
+            String comando = "@FeedReceipt" + "|" + nVar1.ToString();
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -884,9 +884,9 @@ namespace Dalralor
         /// <returns></returns>
         public int FeedJournal(Int16 nVar1)
         {
-            String wruncom = "@FeedJournal" + "|" + nVar1.ToString();
+            String comando = "@FeedJournal" + "|" + nVar1.ToString();
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -898,9 +898,9 @@ namespace Dalralor
         /// <returns></returns>
         public int FeedReceiptJournal(Int16 nVar1)
         {
-            String wruncom = "@FeedReceiptJournal" + "|" + nVar1.ToString();
+            String comando = "@FeedReceiptJournal" + "|" + nVar1.ToString();
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -919,9 +919,9 @@ namespace Dalralor
             strVar1 = strVar1.LimitMaxLength(6);
             strVar2 = strVar2.LimitMaxLength(6);
 
-            String wruncom = "@SetDateTime" + "|" + strVar1 + "|" + strVar2;
+            String comando = "@SetDateTime" + "|" + strVar1 + "|" + strVar2;
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -932,9 +932,9 @@ namespace Dalralor
         /// <returns></returns>
         public int GetDateTime()
         {
-            String wruncom = "@GetDateTime";
+            String comando = "@GetDateTime";
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -964,9 +964,9 @@ namespace Dalralor
             if (nroLinea > 20)
                 return -1;
 
-            String wruncom = "@SetHeaderTrailer" + "|" + nroLinea.ToString() + "|" + strVar2.LimitMaxLength(40).ToFiscalCharacters();
+            String comando = "@SetHeaderTrailer" + "|" + nroLinea.ToString() + "|" + strVar2.LimitMaxLength(40).ToFiscalCharacters();
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -978,9 +978,9 @@ namespace Dalralor
         /// <returns></returns>
         public int GetHeaderTrailer(Int16 nVar1)
         {
-            String wruncom = "@GetHeaderTrailer" + "|" + nVar1.ToString();
+            String comando = "@GetHeaderTrailer" + "|" + nVar1.ToString();
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -1001,8 +1001,8 @@ namespace Dalralor
         {
             // The name is limited to 30 characters, the CUIT to 11 and the address to 40.
             // responsabilidadIVA and tipoDoc are inserted raw and are not length-checked.
-            String wruncom = "@SetCustomerData" + "|" + nombre.LimitMaxLength(30).ToFiscalCharacters()  + "|" + cuit.LimitMaxLength(11).ToFiscalCharacters()  + "|" + responsabilidadIVA + "|" + tipoDoc + "|" + domicilio.LimitMaxLength(40).ToFiscalCharacters();
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@SetCustomerData" + "|" + nombre.LimitMaxLength(30).ToFiscalCharacters()  + "|" + cuit.LimitMaxLength(11).ToFiscalCharacters()  + "|" + responsabilidadIVA + "|" + tipoDoc + "|" + domicilio.LimitMaxLength(40).ToFiscalCharacters();
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -1017,8 +1017,8 @@ namespace Dalralor
         public int SetFantasyName(String byVar1, String strVar2)
         {
             // The name text is limited to 40 characters. The branch identifier is inserted raw.
-            String wruncom = "@SetFantasyName" + "|" + byVar1 + "|" + strVar2.LimitMaxLength(40).ToFiscalCharacters();
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@SetFantasyName" + "|" + byVar1 + "|" + strVar2.LimitMaxLength(40).ToFiscalCharacters();
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -1030,9 +1030,9 @@ namespace Dalralor
         /// <returns></returns>
         public int GetFantasyName(String byVar1)
         {
-            String wruncom = "@GetFantasyName" + "|" + byVar1;
+            String comando = "@GetFantasyName" + "|" + byVar1;
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -1047,8 +1047,8 @@ namespace Dalralor
         {
             // The shipment number is cut to 20 characters but, unlike the other text fields, is
             // not passed through ToFiscalCharacters.
-            String wruncom = "@SetEmbarkNumber" + "|" + byVar1 + "|" + strVar2.LimitMaxLength(20);
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@SetEmbarkNumber" + "|" + byVar1 + "|" + strVar2.LimitMaxLength(20);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -1060,9 +1060,9 @@ namespace Dalralor
         /// <returns></returns>
         public int GetEmbarkNumber(String byVar1)
         {
-            String wruncom = "@GetEmbarkNumber" + "|" + byVar1;
+            String comando = "@GetEmbarkNumber" + "|" + byVar1;
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
             return nRetorno;
         }
 
@@ -1072,9 +1072,9 @@ namespace Dalralor
         /// <returns></returns>
         public int OpenDrawer()
         {
-            String wruncom = "@OpenDrawer";
+            String comando = "@OpenDrawer";
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -1088,9 +1088,9 @@ namespace Dalralor
         public int WriteDisplay(String byVar1, String strVar2)
         {
             // The display text is limited to 16 characters. byVar1 is inserted raw.
-            String wruncom = "@WriteDisplay" + "|" + byVar1 + "|" + strVar2.LimitMaxLength(16).ToFiscalCharacters();
+            String comando = "@WriteDisplay" + "|" + byVar1 + "|" + strVar2.LimitMaxLength(16).ToFiscalCharacters();
 
-            int nRetorno = IF_WRITE(wruncom);
+            int nRetorno = IF_WRITE(comando);
 
             return nRetorno;
         }
@@ -1101,8 +1101,8 @@ namespace Dalralor
         /// <returns></returns>
         public int Sincro()
         {
-            String wruncom = "@Sincro";
-            int nRetorno = IF_WRITE(wruncom);
+            String comando = "@Sincro";
+            int nRetorno = IF_WRITE(comando);
             return nRetorno;
         }
 
