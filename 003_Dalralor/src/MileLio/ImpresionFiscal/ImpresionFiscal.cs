@@ -241,8 +241,7 @@ namespace MileLio.ImpresionFiscal
                                     }
                                 }
 
-                                String desc = "";
-                                desc = l.TextoLinea.LimitMaxLength(20, true);
+                                String desc = l.TextoLinea.LimitMaxLength(20, true);
                                 // Voucher payments print as "<ValeID> PAGO VALE". Other vouchers
                                 // first print a fiscal text line "<ID> (*)" and then use the
                                 // product name. ValeID and ID are read by reflection, so the
@@ -262,7 +261,7 @@ namespace MileLio.ImpresionFiscal
 
 
                                 // An empty description falls back to the SKU.
-                                if ((desc.IsNullOrWhiteSpace()))
+                                if (desc.IsNullOrWhiteSpace())
                                     desc = l.CodigoSKU;
 
                                 // For quantities below -1 the quantity is prefixed, such as "[-3]
@@ -293,7 +292,7 @@ namespace MileLio.ImpresionFiscal
                                             // on the second attempt propagates. descuentoAcumulado
                                             // still adds the full, unreduced amount.
                                             impr.LastItemDiscount(string.Format("Dto {0:0.00}%", l.DescuentoUsuarioYPromoReglas), System.Math.Abs(System.Math.Round((double)descPrecioLinea, 2)), "m", Display, "T");
-                                        } catch (Exception ex) { impr.LastItemDiscount(string.Format("Dto {0:0.00}% FX", l.DescuentoUsuarioYPromoReglas), System.Math.Abs(System.Math.Round((double)descPrecioLinea - 0.01, 2)), "m", Display, "T"); }
+                                        } catch (Exception) { impr.LastItemDiscount(string.Format("Dto {0:0.00}% FX", l.DescuentoUsuarioYPromoReglas), System.Math.Abs(System.Math.Round((double)descPrecioLinea - 0.01, 2)), "m", Display, "T"); }
                                         descuentoAcumulado = descuentoAcumulado + System.Math.Round(descPrecioLinea,2);
                                     }
                                 }
@@ -389,13 +388,13 @@ namespace MileLio.ImpresionFiscal
                                 if (i == MAX_TOTAL_TENDER_LINES) //Limita la cantidad de lineas a 4.
                                 {
                                     decimal total = 0;
-                                    List<IFacturaMedioPago> NoVueltos = factura.IFacturaMediosPagoSinVales;
+                                    List<IFacturaMedioPago> mediosPago = factura.IFacturaMediosPagoSinVales;
                                     // The sum starts at this payment's place in the full list, so
                                     // no payment printed above is counted again.
-                                    for (int j = NoVueltos.IndexOf(pago); j < NoVueltos.Count; j++)
+                                    for (int j = mediosPago.IndexOf(pago); j < mediosPago.Count; j++)
                                     {
-                                        if (NoVueltos[j].Descripcion == null || !NoVueltos[j].Descripcion.ToUpper().StartsWith("VUELTO"))
-                                            total += NoVueltos[j].Monto * NoVueltos[j].ValorCotizacion / factura.ValorCotizacion;
+                                        if (mediosPago[j].Descripcion == null || !mediosPago[j].Descripcion.ToUpper().StartsWith("VUELTO"))
+                                            total += mediosPago[j].Monto * mediosPago[j].ValorCotizacion / factura.ValorCotizacion;
                                     }
 
                                     impr.TotalTender("OTROS" + tempMoneda, System.Convert.ToDouble(total), "T", Display);
@@ -524,7 +523,7 @@ namespace MileLio.ImpresionFiscal
         /// </summary>
         public override bool GetStatus(string printerModelo, string printerPuerto)
         {
-            StatusResponse status = StatusRequest(printerModelo, printerPuerto);
+            StatusRequest(printerModelo, printerPuerto);
             return true;
         }
 
@@ -546,10 +545,8 @@ namespace MileLio.ImpresionFiscal
 
                             if (imprimir1PorArticulo)
                             {
-                                foreach (var lf in factura.LineasReales)
+                                foreach (var l in factura.LineasReales)
                                 {
-                                    IFacturaLinea l = lf;
-
                                     if (l.IsVale || l.IsValeAutoGenerado || l.IsValeMedioPago)
                                         continue;
 
@@ -570,10 +567,8 @@ namespace MileLio.ImpresionFiscal
                             else
                             {
                                 List<IFacturaLinea> lineasFacturasPrint = new List<IFacturaLinea>();
-                                foreach (var lf in factura.LineasReales)
+                                foreach (var l in factura.LineasReales)
                                 {
-                                    IFacturaLinea l = lf;
-
                                     if (l.IsVale || l.IsValeAutoGenerado || l.IsValeMedioPago)
                                         continue;
 
@@ -759,7 +754,7 @@ namespace MileLio.ImpresionFiscal
             // Non-voucher tax is reduced by the general discount percentage. Voucher tax is kept
             // whole, because vouchers already carry the general discount. For example, tax 21 at
             // 10% counts as 18.9.
-            List<Tuple<decimal, double>> listImportesPorTasa = factura.LineasReales.GroupBy(l => new Tuple<decimal, bool>(l.Impuesto, (l.IsVale || l.IsValeAutoGenerado || l.IsValeMedioPago))).Select(g => new Tuple<decimal, double>(g.Key.Item1, g.Sum(x => Convert.ToDouble(x.TotalImpuesto) * (g.Key.Item2 ? 1 : 1 - (double)factura.DescuentoTotalPorcentajeSinConsiderarVales/ 100)))).ToList();//porque el valor de los vales viene con dto.gral aplicado incorrectamente
+            List<Tuple<decimal, double>> listImportesPorTasa = factura.LineasReales.GroupBy(l => new Tuple<decimal, bool>(l.Impuesto, (l.IsVale || l.IsValeAutoGenerado || l.IsValeMedioPago))).Select(g => new Tuple<decimal, double>(g.Key.Item1, g.Sum(x => Convert.ToDouble(x.TotalImpuesto) * (g.Key.Item2 ? 1 : 1 - factura.DescuentoTotalPorcentajeSinConsiderarVales/ 100)))).ToList();//porque el valor de los vales viene con dto.gral aplicado incorrectamente
 
             var detalleImportePorTasa = listImportesPorTasa.GroupBy(s => s.Item1)
                                                  .Select(g => new Tuple<decimal, double>(g.Key, g.Sum(x => x.Item2)))
@@ -873,9 +868,7 @@ namespace MileLio.ImpresionFiscal
             {
                 foreach (var line in header)
                 {
-                    var l = line;
-
-                    impr.PrintNonFiscalText(l.CenterWithSpaces(40), Display, false, false);
+                    impr.PrintNonFiscalText(line.CenterWithSpaces(40), Display, false, false);
                 }
             }
 
