@@ -7,8 +7,6 @@ namespace Brilania.PromocionesCommons.Exceptions
     {
         public IComsRule Regla { get; private set; }
         public IInvoice Factura { get; private set; }
-        private Exception innerException { get; set; }
-
 
         /// <summary>
         /// Keeps the rule and the invoice; the cause becomes InnerException and gives the message.
@@ -18,7 +16,6 @@ namespace Brilania.PromocionesCommons.Exceptions
         {
             this.Regla = reglaAAplicar;
             this.Factura = factura;
-            this.innerException = e;
         }
     }
 }
