@@ -275,7 +275,7 @@ namespace MileLio.ImpresionFiscal
                                     // The unit price is rounded to 2 decimals and sent unsigned.
                                     // The discount calculation below uses the same rounding, so
                                     // the two stay consistent.
-                                    impr.PrintLineItem(desc, l.Cantidad, System.Math.Abs(System.Math.Round((double)l.PrecioUnitarioImpuestoInc, 2)), (double)l.Impuesto, "M", "0.0", Display, "T");
+                                    impr.PrintLineItem(desc, l.Cantidad, System.Math.Abs(System.Math.Round((double)l.PrecioUnitarioImpuestoInc, CIFRAS_REDONDEO)), (double)l.Impuesto, "M", "0.0", Display, "T");
 
                                     if (l.DescuentoUsuarioYPromoReglas > 0)
                                     {
@@ -284,21 +284,21 @@ namespace MileLio.ImpresionFiscal
                                         // 2-decimal unit price, minus its discounted total. For
                                         // example, unit 12.345 rounds to 12.35; times 2 is 24.70;
                                         // with TotalLinea 22.23 the discount is 2.47.
-                                        descPrecioLinea = (decimal)(System.Math.Round((double)l.PrecioUnitarioImpuestoInc, 2) * l.Cantidad) - l.TotalLinea;
+                                        descPrecioLinea = (decimal)(System.Math.Round((double)l.PrecioUnitarioImpuestoInc, CIFRAS_REDONDEO) * l.Cantidad) - l.TotalLinea;
                                         try
                                         {
                                             // If the printer rejects the discount amount, it is
                                             // sent once more, 0.01 lower and marked "FX". An error
                                             // on the second attempt propagates. descuentoAcumulado
                                             // still adds the full, unreduced amount.
-                                            impr.LastItemDiscount(string.Format("Dto {0:0.00}%", l.DescuentoUsuarioYPromoReglas), System.Math.Abs(System.Math.Round((double)descPrecioLinea, 2)), "m", Display, "T");
-                                        } catch (Exception) { impr.LastItemDiscount(string.Format("Dto {0:0.00}% FX", l.DescuentoUsuarioYPromoReglas), System.Math.Abs(System.Math.Round((double)descPrecioLinea - 0.01, 2)), "m", Display, "T"); }
-                                        descuentoAcumulado = descuentoAcumulado + System.Math.Round(descPrecioLinea,2);
+                                            impr.LastItemDiscount(string.Format("Dto {0:0.00}%", l.DescuentoUsuarioYPromoReglas), System.Math.Abs(System.Math.Round((double)descPrecioLinea, CIFRAS_REDONDEO)), "m", Display, "T");
+                                        } catch (Exception) { impr.LastItemDiscount(string.Format("Dto {0:0.00}% FX", l.DescuentoUsuarioYPromoReglas), System.Math.Abs(System.Math.Round((double)descPrecioLinea - 0.01, CIFRAS_REDONDEO)), "m", Display, "T"); }
+                                        descuentoAcumulado = descuentoAcumulado + System.Math.Round(descPrecioLinea, CIFRAS_REDONDEO);
                                     }
                                 }
                                 else
                                 {
-                                    var importe = System.Math.Abs(System.Math.Round((double)l.TotalLinea, 2));
+                                    var importe = System.Math.Abs(System.Math.Round((double)l.TotalLinea, CIFRAS_REDONDEO));
                                     // Only invoices that have a general discount, return lines and
                                     // voucher lines take this branch. For those, TotalLinea of a
                                     // non-voucher return already includes the general discount. So
@@ -340,7 +340,7 @@ namespace MileLio.ImpresionFiscal
 
                             // The value is rounded to cents before the 0.01 threshold, so
                             // remainders smaller than a cent print nothing.
-                            descuentoAcumulado = System.Math.Round(descuentoAcumulado, 2);
+                            descuentoAcumulado = System.Math.Round(descuentoAcumulado, CIFRAS_REDONDEO);
                             if (System.Math.Abs(descuentoAcumulado) >= 0.01m)
                             {
                                 // This snapping only applies when the total equals the rounding
@@ -762,7 +762,7 @@ namespace MileLio.ImpresionFiscal
 
             // Each rate is rounded to cents before the sign test, so -0.004 does not count as
             // negative.
-            var conImpuestoNegativo = detalleImportePorTasa.Where(x => Math.Round(x.Item2, 2) < 0).ToList();
+            var conImpuestoNegativo = detalleImportePorTasa.Where(x => Math.Round(x.Item2, CIFRAS_REDONDEO) < 0).ToList();
 
             if (conImpuestoNegativo.Count == 0)
                 return false;
@@ -916,11 +916,11 @@ namespace MileLio.ImpresionFiscal
         {
             double impTasa = factura.ImpuestoEmpresaTasa;
 
-            if (System.Math.Round(factura.Redondeo, 2) >= 0.01M)
-                impr.PrintLineItem("REDONDEO", 1, System.Math.Round(System.Convert.ToDouble(factura.Redondeo), 2), impTasa, "M", "0.0", Display, "T");
+            if (System.Math.Round(factura.Redondeo, CIFRAS_REDONDEO) >= 0.01M)
+                impr.PrintLineItem("REDONDEO", 1, System.Math.Round(System.Convert.ToDouble(factura.Redondeo), CIFRAS_REDONDEO), impTasa, "M", "0.0", Display, "T");
 
-            if (System.Math.Round(factura.Recargo, 2) >= 0.01M)
-                impr.ReturnRecharge("RECARGO", System.Convert.ToDouble(System.Math.Round(factura.Recargo, 2)), impTasa, "M", "0.0", Display, "T", "B");
+            if (System.Math.Round(factura.Recargo, CIFRAS_REDONDEO) >= 0.01M)
+                impr.ReturnRecharge("RECARGO", System.Convert.ToDouble(System.Math.Round(factura.Recargo, CIFRAS_REDONDEO)), impTasa, "M", "0.0", Display, "T", "B");
         }
 
         private List<IFacturaLinea> OrdenarLineasFactura_PrimeroVentas_LuegoDevoluciones(IFactura factura)
